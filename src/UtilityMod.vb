@@ -1,0 +1,252 @@
+Imports System.Runtime.InteropServices
+Imports System.IO
+
+Module UtilityMod
+
+#Region "WaitforExit"
+
+    Private Const PROCESS_QUERY_INFORMATION = &H400
+    Private Const STILL_ALIVE = &H103
+    Private Const SYNCHRONIZE = &H100000
+
+    Private Declare Function OpenProcess Lib "kernel32" _
+    (ByVal dwDesiredAccess As Long, ByVal bInheritHandle As Long, _
+    ByVal dwProcessId As Long) As Long
+
+    Private Declare Function CloseHandle Lib "kernel32" _
+    (ByVal hObject As Long) As Long
+
+    Private Declare Function GetExitCodeProcess Lib "kernel32" _
+    (ByVal hProcess As Integer, ByRef lpExitCode As Integer) _
+    As Integer
+
+    ''' <summary>
+    ''' All the wrappers below share these fields, so one external command must finish before
+    ''' another starts.
+    ''' </summary>
+    Private ExitCode As Long
+    Private hProcess As Long
+    ''' <summary>
+    ''' Zero while a command runs, -1 (True) once it has returned.
+    ''' </summary>
+    Private isDone As Long
+
+#End Region
+
+    Public Sub fnFormat(ByVal sDriveName As String, ByVal sFormatType As String)
+        ' Errors are ignored, so the caller gets no sign that a step failed.
+        On Error Resume Next
+        Dim t As Long
+        ' sDriveName is joined directly onto the switches, so any separator has to come from the
+        ' caller. /Y skips format's confirmation prompt, which nobody could answer in a hidden
+        ' window. Wait is True, so Shell returns only after the command exits.
+        t = Shell(Environment.GetEnvironmentVariable("SystemRoot") + "\system32\format.com " & sDriveName & "/FS:" & sFormatType & "/V:/Y", AppWinStyle.Hide, True)
+        hProcess = OpenProcess(SYNCHRONIZE Or _
+                  PROCESS_QUERY_INFORMATION, 0, t)
+        isDone = 0
+        ' Polls until the exit code is no longer &H103 (259, still running), pumping messages so
+        ' the form stays responsive.
+        Do
+            GetExitCodeProcess(hProcess, ExitCode)
+            System.Windows.Forms.Application.DoEvents()
+        Loop While ExitCode = STILL_ALIVE
+        CloseHandle(hProcess)
+        isDone = -1
+
+    End Sub
+
+    Public Sub fnConvert(ByVal sDriveName As String, ByVal sFormatType As String)
+        On Error Resume Next
+        Dim t As Long
+        t = Shell(Environment.GetEnvironmentVariable("SystemRoot") + "\system32\convert.exe " & sDriveName & "/FS:" & sFormatType, AppWinStyle.Hide, True)
+        hProcess = OpenProcess(SYNCHRONIZE Or _
+                  PROCESS_QUERY_INFORMATION, 0, t)
+        isDone = 0
+        Do
+            GetExitCodeProcess(hProcess, ExitCode)
+            System.Windows.Forms.Application.DoEvents()
+        Loop While ExitCode = STILL_ALIVE
+        CloseHandle(hProcess)
+        isDone = -1
+
+    End Sub
+
+    Public Sub fnXCopy(ByVal sSrcDriveName As String, ByVal sDestDriveName As String)
+        On Error Resume Next
+        Dim t As Long
+        ' The source must end in a backslash, e.g. "D:\" gives "D:\*.*". /s /e copy all
+        ' subfolders, including empty ones; /y overwrites without asking.
+        t = Shell(Environment.GetEnvironmentVariable("SystemRoot") + "\system32\xcopy.exe " & Chr(34) & sSrcDriveName & "*.*" & Chr(34) & " /s /e /f /y " & sDestDriveName, AppWinStyle.Hide, True)
+        hProcess = OpenProcess(SYNCHRONIZE Or _
+                  PROCESS_QUERY_INFORMATION, 0, t)
+        isDone = 0
+        Do
+            GetExitCodeProcess(hProcess, ExitCode)
+            System.Windows.Forms.Application.DoEvents()
+        Loop While ExitCode = STILL_ALIVE
+        CloseHandle(hProcess)
+        isDone = -1
+
+    End Sub
+
+    Public Sub fnBootsec(ByVal sSrcDriveName As String, ByVal sDestDriveName As String)
+        On Error Resume Next
+        Dim t As Long
+        Dim bit As String
+        Dim pro As String
+        pro = Environment.GetEnvironmentVariable("PROCESSOR_ARCHITECTURE")
+        ' On x86 the bundled bootsect.exe is used, otherwise the one on the source media. Here the
+        ' source has no trailing backslash: "D:" gives "D:\boot\bootsect.exe".
+        If pro = "x86" Then
+            bit = sAppPath & "\boot\bootsect.exe"
+        Else
+            bit = sSrcDriveName & "\boot\bootsect.exe"
+        End If
+        t = Shell(bit & " /nt60 " & sDestDriveName, AppWinStyle.Hide, True)
+        hProcess = OpenProcess(SYNCHRONIZE Or _
+                  PROCESS_QUERY_INFORMATION, 0, t)
+        isDone = 0
+        Do
+            GetExitCodeProcess(hProcess, ExitCode)
+            System.Windows.Forms.Application.DoEvents()
+        Loop While ExitCode = STILL_ALIVE
+        CloseHandle(hProcess)
+        isDone = -1
+
+    End Sub
+
+    Public Sub fnDiskpart(ByVal sFileName As String)
+        On Error Resume Next
+        Dim t As Long
+        ' The script path is not quoted, so it must not contain spaces.
+        t = Shell(Environment.GetEnvironmentVariable("SystemRoot") + "\system32\diskpart.exe /s " & sFileName, AppWinStyle.Hide, True)
+        hProcess = OpenProcess(SYNCHRONIZE Or _
+                  PROCESS_QUERY_INFORMATION, 0, t)
+        isDone = 0
+        Do
+            GetExitCodeProcess(hProcess, ExitCode)
+            System.Windows.Forms.Application.DoEvents()
+        Loop While ExitCode = STILL_ALIVE
+        CloseHandle(hProcess)
+        isDone = -1
+
+    End Sub
+
+    Public Sub fnGrubinst(ByVal sDestDriveIndex As Integer)
+        On Error Resume Next
+        Dim t As Long
+        ' The index is a BIOS disk number; 1 gives "(hd1)".
+        t = Shell(sAppPath & "\grub4dos\grubinst.exe --skip-mbr-test (hd" & sDestDriveIndex & ")", AppWinStyle.Hide, True)
+        hProcess = OpenProcess(SYNCHRONIZE Or _
+                  PROCESS_QUERY_INFORMATION, 0, t)
+        isDone = 0
+        Do
+            GetExitCodeProcess(hProcess, ExitCode)
+            System.Windows.Forms.Application.DoEvents()
+        Loop While ExitCode = STILL_ALIVE
+        CloseHandle(hProcess)
+        isDone = -1
+
+    End Sub
+
+    Public Sub fnLable(ByVal sDriveName As String)
+        On Error Resume Next
+        Dim t As Long
+        ' With "E:" this builds "E:OS_Setup_USB", a drive followed by a label.
+        t = Shell(Environment.GetEnvironmentVariable("SystemRoot") + "\system32\label.exe " & sDriveName & "OS_Setup_USB", AppWinStyle.Hide, True)
+        hProcess = OpenProcess(SYNCHRONIZE Or _
+                  PROCESS_QUERY_INFORMATION, 0, t)
+        isDone = 0
+        Do
+            GetExitCodeProcess(hProcess, ExitCode)
+            System.Windows.Forms.Application.DoEvents()
+        Loop While ExitCode = STILL_ALIVE
+        CloseHandle(hProcess)
+        isDone = -1
+
+    End Sub
+
+    ''' <summary>
+    ''' Target paths drop the first three characters of each source path. With sDest "E:\",
+    ''' "D:\sources\a.wim" becomes "E:\sources\a.wim". So sSrc must sit under an "X:\" root and
+    ''' sDest must end with a backslash.
+    ''' </summary>
+    Public Sub fnXCOPYInCopy(ByVal sSrc As String, ByVal sDest As String)
+        Dim mDir As New DirectoryInfo(sSrc)
+        Dim dir As DirectoryInfo
+        Dim dirs As DirectoryInfo()
+        Dim Fil As FileInfo
+        Dim Fils As FileInfo()
+
+        dirs = mDir.GetDirectories
+        For Each dir In dirs
+            ' Deleting an existing target folder first keeps stale files from earlier runs out of
+            ' it.
+            If Directory.Exists(sDest & Mid(dir.FullName, 4)) Then
+                Directory.Delete(sDest & Mid(dir.FullName, 4), True)
+            End If
+
+            Directory.CreateDirectory(sDest & Mid(dir.FullName, 4))
+            ' Deeper folders are filled before this folder's own files are copied.
+            fnCopyFile(dir.FullName, sDest)
+
+            Dim sdir As New DirectoryInfo(dir.FullName)
+            Fils = sdir.GetFiles
+
+            For Each Fil In Fils
+                Mainfrm.lblStatus.Text = "Copy File: " & Fil.Name
+                File.Copy(Fil.FullName, sDest & Mid(Fil.FullName, 4), True)
+                System.Windows.Forms.Application.DoEvents()
+            Next
+            sdir = Nothing
+        Next
+
+        ' Files at the top level of sSrc are copied last.
+        Dim mdir1 As New DirectoryInfo(sSrc)
+        Fils = mdir1.GetFiles
+
+        For Each Fil In Fils
+            Mainfrm.lblStatus.Text = "Copy File: " & Fil.Name
+            File.Copy(Fil.FullName, sDest & Mid(Fil.FullName, 4), True)
+            System.Windows.Forms.Application.DoEvents()
+        Next
+        mdir1 = Nothing
+        mDir = Nothing
+    End Sub
+
+    ''' <summary>
+    ''' Recreates each subfolder of srcDir under destDir and copies its files, depth first. There is
+    ''' no error handler, so I/O exceptions reach the caller.
+    ''' </summary>
+    Public Sub fnCopyFile(ByVal srcDir As String, ByVal destDir As String)
+
+        Dim mDir As New DirectoryInfo(srcDir)
+        Dim dir As DirectoryInfo
+        Dim dirs As DirectoryInfo()
+
+        Dim Fil As FileInfo
+        Dim Fils As FileInfo()
+
+        dirs = mDir.GetDirectories
+        System.Windows.Forms.Application.DoEvents()
+
+        For Each dir In dirs
+            If Directory.Exists(destDir & Mid(dir.FullName, 4)) Then
+                Directory.Delete(destDir & Mid(dir.FullName, 4), True)
+            End If
+
+            Directory.CreateDirectory(destDir & Mid(dir.FullName, 4))
+
+            Fils = dir.GetFiles
+            For Each Fil In Fils
+                Mainfrm.lblStatus.Text = "Copy File: " & Fil.Name
+                File.Copy(Fil.FullName, destDir & Mid(Fil.FullName, 4), True)
+                System.Windows.Forms.Application.DoEvents()
+            Next
+
+            fnCopyFile(dir.FullName, destDir)
+        Next
+
+        mDir = Nothing
+    End Sub
+End Module
