@@ -88,6 +88,11 @@ Public Class Mainfrm
         imgStart.Enabled = True
     End Sub
 
+    Private Sub Mainfrm_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        bFormDragging = True
+        oPointClicked = New Point(e.X, e.Y)
+    End Sub
+
     Private Sub Mainfrm_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
         If bFormDragging Then
             Dim oPointMoveTo As Point
