@@ -493,6 +493,7 @@ Module SysModule
             oDiskIndexSelected = GetDiskSelectedIndex(Mainfrm.comboDest.Text.Replace("\", ""))
             If oDiskIndexSelected = -1 Then
                 MsgBox(oLangMsg(oLangCode - 1, 13), vbOKOnly + vbInformation, oLangMsg(oLangCode - 1, 10))
+                bResult = False
             Else
                 ' A removable target is reformatted in place and keeps its letter. A fixed target
                 ' is repartitioned by a diskpart script first.
@@ -579,6 +580,7 @@ Module SysModule
             oDiskIndexSelected = GetDiskSelectedIndex(Mainfrm.comboDest.Text.Replace("\", ""))
             If oDiskIndexSelected = -1 Then
                 MsgBox(oLangMsg(oLangCode - 1, 13), vbOKOnly + vbInformation, oLangMsg(oLangCode - 1, 10))
+                bResult = False
             Else
                 '   Build script
                 If bResult Then
@@ -630,6 +632,7 @@ Module SysModule
             oDiskIndexSelected = GetDiskSelectedIndex(Mainfrm.comboDest.Text.Replace("\", ""))
             If oDiskIndexSelected = -1 Then
                 MsgBox(oLangMsg(oLangCode - 1, 13), vbOKOnly + vbInformation, oLangMsg(oLangCode - 1, 10))
+                bResult = False
             Else
                 '   Build script
                 If bResult Then
