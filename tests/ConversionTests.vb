@@ -23,16 +23,21 @@ Public Class ConversionTests
         Directory.Delete(Dvd, True)
     End Sub
 
-    ' Opens the window with a stick on disk 1 that holds an old file, picks the DVD and the
-    ' destination, and presses Start.
-    Private Function Start(ByVal destination As String, ByVal Optional systemType As Integer = 0) As Mainfrm
+    ' Opens the window with a stick on disk 1 that holds an old file, answering message boxes.
+    Private Function OpenWithStick() As Mainfrm
         Dim main As Mainfrm = OpenMainWindow("0 $W/C 500000000000", "1 $W/E 8000000000 125F")
         Directory.CreateDirectory(Work & "/E")
         File.WriteAllText(Work & "/E/old.txt", "old")
+        AnswerMessageBoxes()
+        Return main
+    End Function
+
+    ' Picks the DVD and the destination, and presses Start.
+    Private Function Start(ByVal destination As String, ByVal Optional systemType As Integer = 0) As Mainfrm
+        Dim main As Mainfrm = OpenWithStick()
         If systemType <> 0 Then iSysType = systemType
         main.comboSrc.Text = Dvd
         main.comboDest.Text = destination.Replace("$W", Work)
-        AnswerMessageBoxes()
         Raise(main.imgStart, "OnClick", EventArgs.Empty)
         Return main
     End Function
@@ -47,10 +52,7 @@ Public Class ConversionTests
 
     <Fact>
     Public Sub StartChecksThePicksAndAsksFirstWithoutTouchingTheStick()
-        Dim main As Mainfrm = OpenMainWindow("1 $W/E 8000000000 125F")
-        Directory.CreateDirectory(Work & "/E")
-        File.WriteAllText(Work & "/E/old.txt", "old")
-        AnswerMessageBoxes()
+        Dim main As Mainfrm = OpenWithStick()
         Raise(main.imgStart, "OnClick", EventArgs.Empty)
         main.comboSrc.Text = Work & "/"
         Raise(main.imgStart, "OnClick", EventArgs.Empty)

@@ -17,16 +17,21 @@ Friend Module Harness
     ' Describes the stand-in disks, then opens the main window as the splash does (its Load runs
     ' SysInit).
     Friend Function OpenMainWindow(ByVal ParamArray volumes As String()) As Mainfrm
+        Prepare(volumes)
+        Dim main As Mainfrm = OS2Go.My.MyProject.Forms.Mainfrm
+        main.Show()
+        Return main
+    End Function
+
+    ' Makes the test's folder, describes the stand-in disks and points the program at the tools.
+    Friend Sub Prepare(ByVal ParamArray volumes As String())
         Work = Path.Combine(Path.GetTempPath(), "os2go-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(Work)
         Describe(volumes)
         Environment.SetEnvironmentVariable("SystemRoot", Path.Combine(Repo, "stubs", "windows"))
         Shown.Clear()
         Answers.Clear()
-        Dim main As Mainfrm = OS2Go.My.MyProject.Forms.Mainfrm
-        main.Show()
-        Return main
-    End Function
+    End Sub
 
     ' Writes the description that the WMI and disk tool stand-ins read.
     Friend Sub Describe(ByVal ParamArray volumes As String())

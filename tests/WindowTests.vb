@@ -11,9 +11,7 @@ Public Class WindowTests
 
     <Fact>
     Public Sub LaunchShowsTheSplashForThreeSecondsThenTheMainWindowInEnglish()
-        Work = Path.Combine(Path.GetTempPath(), "os2go-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(Work)
-        Describe("1 $W/E 8000000000 125F")
+        Prepare("1 $W/E 8000000000 125F")
         Dim started As Date = Date.Now
         OS2Go.My.MyProject.Forms.Openfrm.Show()
 
