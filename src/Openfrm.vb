@@ -7,6 +7,7 @@ Public Class Openfrm
     End Sub
 
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
+        Timer1.Stop()
         Me.Hide()
         Mainfrm.Show()
     End Sub

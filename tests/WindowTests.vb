@@ -18,6 +18,7 @@ Public Class WindowTests
         Assert.True(WaitFor(Function() OS2Go.My.MyProject.Forms.Mainfrm.Visible, 6))
         Assert.InRange((Date.Now - started).TotalSeconds, 2.9, 6)
         Assert.False(OS2Go.My.MyProject.Forms.Openfrm.Visible)
+        Assert.False(OS2Go.My.MyProject.Forms.Openfrm.Timer1.Enabled)
         Dim main As Mainfrm = OS2Go.My.MyProject.Forms.Mainfrm
         Assert.Equal({"Source:", "Destination:", "Selections:", "Progress:"}, {main.lblSource.Text, main.lblTarget.Text, main.gpSetting.Text, main.gpProgress.Text})
         Assert.Equal({"繁體中文", "简体中文", "English"}, main.comboLang.Items.Cast(Of String)())
