@@ -97,10 +97,9 @@ Public Class Mainfrm
         If bFormDragging Then
             Dim oPointMoveTo As Point
             oPointMoveTo = Me.PointToScreen(New Point(e.X, e.Y))
-            ' Places the window so the grabbed point stays under the cursor, shifted up by the
-            ' caption height plus the border height. Example: grabbed at (50, 20), cursor at
-            ' screen (400, 300), caption 23 and border 1 give a location of (350, 256).
-            oPointMoveTo.Offset(-oPointClicked.X, -(oPointClicked.Y + SystemInformation.CaptionHeight + SystemInformation.BorderSize.Height))
+            ' Places the window so the grabbed point stays under the cursor. Example: grabbed at
+            ' (50, 20), cursor at screen (400, 300) give a location of (350, 280).
+            oPointMoveTo.Offset(-oPointClicked.X, -oPointClicked.Y)
             Me.Location = oPointMoveTo
         End If
     End Sub

@@ -93,7 +93,7 @@ Public Class WindowTests
         Dim main As Mainfrm = OpenMainWindow()
         Raise(main, "OnMouseDown", New MouseEventArgs(MouseButtons.Left, 1, 50, 20, 0))
         Dim expected As Point = main.PointToScreen(New Point(150, 120))
-        expected.Offset(-50, -(20 + SystemInformation.CaptionHeight + SystemInformation.BorderSize.Height))
+        expected.Offset(-50, -20)
 
         Raise(main, "OnMouseMove", New MouseEventArgs(MouseButtons.Left, 0, 150, 120, 0))
         Assert.Equal(expected, main.Location)
