@@ -756,7 +756,8 @@ Module SysModule
     End Function
 
     ''' <summary>
-    ''' Returns True in every case. If the script file is absent, diskpart is not run at all.
+    ''' Returns False when diskpart cannot be started. If the script file is absent, diskpart is
+    ''' not run at all.
     ''' </summary>
     Public Function FnVisaDiskpart() As Boolean
         Dim bRet As Boolean
@@ -764,7 +765,7 @@ Module SysModule
         bRet = True
         sFullFileName = sAppPath + "\ostogo.script"
         If System.IO.File.Exists(sFullFileName) = True Then
-            fnDiskpart(sFullFileName)
+            bRet = fnDiskpart(sFullFileName)
         End If
 
         Return bRet
@@ -813,9 +814,9 @@ Module SysModule
         ' The contents of file-copy-to-ufd are copied to the root of the new volume before the
         ' boot loader is installed on the same disk index.
         Dim sSrcFolder As String = sAppPath + "\file-copy-to-ufd\"
-        fnXCopy(sSrcFolder, sDiskName)
+        bRet = fnXCopy(sSrcFolder, sDiskName)
 
-        fnGrubinst(oDiskIndexSelected)
+        bRet = fnGrubinst(oDiskIndexSelected) And bRet
 
         Return bRet
     End Function
@@ -831,8 +832,8 @@ Module SysModule
         sDiskLabel = Mainfrm.comboDest.Text.Replace("\", "")
 
         ' Order matters: the volume is formatted FAT32 first, then converted to NTFS in place.
-        fnFormat(sDiskLabel, "FAT32")
-        fnConvert(sDiskLabel, "NTFS")
+        bRet = fnFormat(sDiskLabel, "FAT32")
+        bRet = fnConvert(sDiskLabel, "NTFS") And bRet
 
         Return bRet
     End Function
@@ -865,7 +866,7 @@ Module SysModule
             bRet = False
             MsgBox(oLangMsg(oLangCode - 1, 14), vbOKOnly + vbInformation, oLangMsg(oLangCode - 1, 10))
         Else
-            fnFormat(sDiskName, "NTFS")
+            bRet = fnFormat(sDiskName, "NTFS")
         End If
 
         Return bRet
@@ -905,7 +906,7 @@ Module SysModule
         sSourceDisk = Mainfrm.comboSrc.Text.Replace("\", "")
         sTargetDisk = Mainfrm.comboDest.Text.Replace("\", "")
 
-        fnBootsec(sSourceDisk, sTargetDisk)
+        bRet = fnBootsec(sSourceDisk, sTargetDisk)
 
         Return bRet
     End Function
@@ -930,9 +931,9 @@ Module SysModule
         Else
 
             Dim sSrcFolder As String = sAppPath + "\file-copy-to-ufd\"
-            fnXCopy(sSrcFolder, sDiskName)
+            bRet = fnXCopy(sSrcFolder, sDiskName)
 
-            fnGrubinst(oDiskIndexSelected)
+            bRet = fnGrubinst(oDiskIndexSelected) And bRet
         End If
 
         Return bRet
@@ -983,7 +984,7 @@ Module SysModule
         bRet = True
         sFullFileName = sAppPath + "\ostogo.script"
         If System.IO.File.Exists(sFullFileName) = True Then
-            fnDiskpart(sFullFileName)
+            bRet = fnDiskpart(sFullFileName)
         End If
 
         Return bRet
@@ -1008,7 +1009,7 @@ Module SysModule
             bRet = False
             MsgBox(oLangMsg(oLangCode - 1, 14), vbOKOnly + vbInformation, oLangMsg(oLangCode - 1, 10))
         Else
-            fnLable(sDiskName)
+            bRet = fnLable(sDiskName)
         End If
 
         Return bRet

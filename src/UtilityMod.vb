@@ -33,14 +33,15 @@ Module UtilityMod
 
 #End Region
 
-    Public Sub fnFormat(ByVal sDriveName As String, ByVal sFormatType As String)
-        ' Errors are ignored, so the caller gets no sign that a step failed.
+    Public Function fnFormat(ByVal sDriveName As String, ByVal sFormatType As String) As Boolean
+        ' Returns False when the command cannot be started; other errors are ignored.
         On Error Resume Next
         Dim t As Long
         ' sDriveName is joined directly onto the switches, so any separator has to come from the
         ' caller. /Y skips format's confirmation prompt, which nobody could answer in a hidden
         ' window. Wait is True, so Shell returns only after the command exits.
         t = Shell(Environment.GetEnvironmentVariable("SystemRoot") + "\system32\format.com " & sDriveName & "/FS:" & sFormatType & "/V:/Y", AppWinStyle.Hide, True)
+        fnFormat = (Err.Number = 0)
         hProcess = OpenProcess(SYNCHRONIZE Or _
                   PROCESS_QUERY_INFORMATION, 0, t)
         isDone = 0
@@ -53,12 +54,13 @@ Module UtilityMod
         CloseHandle(hProcess)
         isDone = -1
 
-    End Sub
+    End Function
 
-    Public Sub fnConvert(ByVal sDriveName As String, ByVal sFormatType As String)
+    Public Function fnConvert(ByVal sDriveName As String, ByVal sFormatType As String) As Boolean
         On Error Resume Next
         Dim t As Long
         t = Shell(Environment.GetEnvironmentVariable("SystemRoot") + "\system32\convert.exe " & sDriveName & "/FS:" & sFormatType, AppWinStyle.Hide, True)
+        fnConvert = (Err.Number = 0)
         hProcess = OpenProcess(SYNCHRONIZE Or _
                   PROCESS_QUERY_INFORMATION, 0, t)
         isDone = 0
@@ -69,14 +71,15 @@ Module UtilityMod
         CloseHandle(hProcess)
         isDone = -1
 
-    End Sub
+    End Function
 
-    Public Sub fnXCopy(ByVal sSrcDriveName As String, ByVal sDestDriveName As String)
+    Public Function fnXCopy(ByVal sSrcDriveName As String, ByVal sDestDriveName As String) As Boolean
         On Error Resume Next
         Dim t As Long
         ' The source must end in a backslash, e.g. "D:\" gives "D:\*.*". /s /e copy all
         ' subfolders, including empty ones; /y overwrites without asking.
         t = Shell(Environment.GetEnvironmentVariable("SystemRoot") + "\system32\xcopy.exe " & Chr(34) & sSrcDriveName & "*.*" & Chr(34) & " /s /e /f /y " & sDestDriveName, AppWinStyle.Hide, True)
+        fnXCopy = (Err.Number = 0)
         hProcess = OpenProcess(SYNCHRONIZE Or _
                   PROCESS_QUERY_INFORMATION, 0, t)
         isDone = 0
@@ -87,9 +90,9 @@ Module UtilityMod
         CloseHandle(hProcess)
         isDone = -1
 
-    End Sub
+    End Function
 
-    Public Sub fnBootsec(ByVal sSrcDriveName As String, ByVal sDestDriveName As String)
+    Public Function fnBootsec(ByVal sSrcDriveName As String, ByVal sDestDriveName As String) As Boolean
         On Error Resume Next
         Dim t As Long
         Dim bit As String
@@ -103,6 +106,7 @@ Module UtilityMod
             bit = sSrcDriveName & "\boot\bootsect.exe"
         End If
         t = Shell(bit & " /nt60 " & sDestDriveName, AppWinStyle.Hide, True)
+        fnBootsec = (Err.Number = 0)
         hProcess = OpenProcess(SYNCHRONIZE Or _
                   PROCESS_QUERY_INFORMATION, 0, t)
         isDone = 0
@@ -113,13 +117,14 @@ Module UtilityMod
         CloseHandle(hProcess)
         isDone = -1
 
-    End Sub
+    End Function
 
-    Public Sub fnDiskpart(ByVal sFileName As String)
+    Public Function fnDiskpart(ByVal sFileName As String) As Boolean
         On Error Resume Next
         Dim t As Long
         ' The script path is not quoted, so it must not contain spaces.
         t = Shell(Environment.GetEnvironmentVariable("SystemRoot") + "\system32\diskpart.exe /s " & sFileName, AppWinStyle.Hide, True)
+        fnDiskpart = (Err.Number = 0)
         hProcess = OpenProcess(SYNCHRONIZE Or _
                   PROCESS_QUERY_INFORMATION, 0, t)
         isDone = 0
@@ -130,13 +135,14 @@ Module UtilityMod
         CloseHandle(hProcess)
         isDone = -1
 
-    End Sub
+    End Function
 
-    Public Sub fnGrubinst(ByVal sDestDriveIndex As Integer)
+    Public Function fnGrubinst(ByVal sDestDriveIndex As Integer) As Boolean
         On Error Resume Next
         Dim t As Long
         ' The index is a BIOS disk number; 1 gives "(hd1)".
         t = Shell(sAppPath & "\grub4dos\grubinst.exe --skip-mbr-test (hd" & sDestDriveIndex & ")", AppWinStyle.Hide, True)
+        fnGrubinst = (Err.Number = 0)
         hProcess = OpenProcess(SYNCHRONIZE Or _
                   PROCESS_QUERY_INFORMATION, 0, t)
         isDone = 0
@@ -147,13 +153,14 @@ Module UtilityMod
         CloseHandle(hProcess)
         isDone = -1
 
-    End Sub
+    End Function
 
-    Public Sub fnLable(ByVal sDriveName As String)
+    Public Function fnLable(ByVal sDriveName As String) As Boolean
         On Error Resume Next
         Dim t As Long
         ' With "E:" this builds "E:OS_Setup_USB", a drive followed by a label.
         t = Shell(Environment.GetEnvironmentVariable("SystemRoot") + "\system32\label.exe " & sDriveName & "OS_Setup_USB", AppWinStyle.Hide, True)
+        fnLable = (Err.Number = 0)
         hProcess = OpenProcess(SYNCHRONIZE Or _
                   PROCESS_QUERY_INFORMATION, 0, t)
         isDone = 0
@@ -164,7 +171,7 @@ Module UtilityMod
         CloseHandle(hProcess)
         isDone = -1
 
-    End Sub
+    End Function
 
     ''' <summary>
     ''' Target paths drop the first three characters of each source path. With sDest "E:\",

@@ -32,10 +32,16 @@ Public Class ConversionTests
         Return main
     End Function
 
-    ' Picks the DVD and the destination, and presses Start.
-    Private Function Start(ByVal destination As String, ByVal Optional systemType As Integer = 0) As Mainfrm
+    ' Picks the DVD and the destination, and presses Start, with the disk tools but a missing one.
+    Private Function Start(ByVal destination As String, ByVal Optional systemType As Integer = 0, ByVal Optional missingTool As String = "") As Mainfrm
         Dim main As Mainfrm = OpenWithStick()
         If systemType <> 0 Then iSysType = systemType
+        Dim tools As String = Path.Combine(Work, "windows", "system32")
+        Directory.CreateDirectory(tools)
+        For Each tool As String In Directory.GetFiles(Path.Combine(Repo, "stubs", "windows", "system32"))
+            If Path.GetFileName(tool) <> missingTool Then File.Copy(tool, Path.Combine(tools, Path.GetFileName(tool)))
+        Next
+        Environment.SetEnvironmentVariable("SystemRoot", Path.Combine(Work, "windows"))
         main.comboSrc.Text = Dvd
         main.comboDest.Text = destination.Replace("$W", Work)
         Raise(main.imgStart, "OnClick", EventArgs.Empty)
@@ -94,6 +100,20 @@ Public Class ConversionTests
         Assert.Contains("format " & Work & "/E NTFS", Recorded())
         Assert.Equal("label " & Work & "/E OS_Setup_USB", Recorded().Last())
         Assert.Equal(3, main.pbProcess.Value)
+    End Sub
+
+    <Fact>
+    Public Sub ADiskToolThatCannotStartEndsInFailure()
+        ' XP: the new partition is not formatted, so nothing is copied onto it.
+        Start("$W/E", 1, "format.com")
+        Assert.Equal({Confirmation(Work & "/E"), Message(15)}, Shown)
+        Assert.Empty(StickFiles())
+        CloseAll()
+
+        ' Vista/7: the boot menu is not copied.
+        Start("$W/E", 0, "xcopy.exe")
+        Assert.Equal({Confirmation(Work & "/E"), Message(15)}, Shown)
+        Assert.DoesNotContain("menu.lst", StickFiles())
     End Sub
 
     <Fact>
