@@ -409,9 +409,11 @@ Module SysModule
         ' ReDim without Preserve discards the names GetDiskInfo stored.
         ReDim oDiskNameArr(iDisk)
 
+        iDisk = 0
         For Each oDisk In oDisks
             If oDisk.DriveType = DriveType.Removable Or oDisk.DriveType = DriveType.Fixed Then
                 oDiskNameArr(iDisk) = oDisk.Name
+                iDisk = iDisk + 1
             End If
         Next
 
