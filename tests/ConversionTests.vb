@@ -32,16 +32,18 @@ Public Class ConversionTests
         Return main
     End Function
 
-    ' Picks the DVD and the destination, and presses Start, with the disk tools but a missing one.
+    ' Picks the DVD and the destination, and presses Start; with missingTool, the disk tools lack that one.
     Private Function Start(ByVal destination As String, ByVal Optional systemType As Integer = 0, ByVal Optional missingTool As String = "") As Mainfrm
         Dim main As Mainfrm = OpenWithStick()
         If systemType <> 0 Then iSysType = systemType
-        Dim tools As String = Path.Combine(Work, "windows", "system32")
-        Directory.CreateDirectory(tools)
-        For Each tool As String In Directory.GetFiles(Path.Combine(Repo, "stubs", "windows", "system32"))
-            If Path.GetFileName(tool) <> missingTool Then File.Copy(tool, Path.Combine(tools, Path.GetFileName(tool)))
-        Next
-        Environment.SetEnvironmentVariable("SystemRoot", Path.Combine(Work, "windows"))
+        If missingTool <> "" Then
+            Dim tools As String = Path.Combine(Work, "windows", "system32")
+            Directory.CreateDirectory(tools)
+            For Each tool As String In Directory.GetFiles(Path.Combine(Repo, "stubs", "windows", "system32"))
+                If Path.GetFileName(tool) <> missingTool Then File.Copy(tool, Path.Combine(tools, Path.GetFileName(tool)))
+            Next
+            Environment.SetEnvironmentVariable("SystemRoot", Path.Combine(Work, "windows"))
+        End If
         main.comboSrc.Text = Dvd
         main.comboDest.Text = destination.Replace("$W", Work)
         Raise(main.imgStart, "OnClick", EventArgs.Empty)
