@@ -1,7 +1,7 @@
 Imports System.IO
 Imports OS2Go
 
-' Jobs 5 and 6: the Start button's checks and the conversion onto the stand-in disks.
+' The Start button's checks and the conversion onto the stand-in disks.
 Public Class ConversionTests
     Implements IDisposable
 

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports OS2Go
 
-' Jobs 3 and 4: the source and destination lists, and the disk rules they rest on.
+' The source and destination lists, and the disk rules they rest on.
 Public Class DiskTests
     Implements IDisposable
 

@@ -1,7 +1,7 @@
 Imports System.IO
 Imports OS2Go
 
-' Jobs 1, 2, 7, 8 and 9: the splash, the main window, its languages, help and window buttons.
+' The splash, the main window, its languages, help and window buttons, and dragging it.
 Public Class WindowTests
     Implements IDisposable
 
