@@ -6,7 +6,7 @@ Module UtilityMod
 #Region "WaitforExit"
 
     Private Const PROCESS_QUERY_INFORMATION = &H400
-    Private Const STILL_ALIVE = &H103
+    Private Const STILL_ACTIVE = &H103
     Private Const SYNCHRONIZE = &H100000
 
     Private Declare Function OpenProcess Lib "kernel32" _
@@ -50,7 +50,7 @@ Module UtilityMod
         Do
             GetExitCodeProcess(hProcess, ExitCode)
             System.Windows.Forms.Application.DoEvents()
-        Loop While ExitCode = STILL_ALIVE
+        Loop While ExitCode = STILL_ACTIVE
         CloseHandle(hProcess)
         isDone = -1
 
@@ -67,7 +67,7 @@ Module UtilityMod
         Do
             GetExitCodeProcess(hProcess, ExitCode)
             System.Windows.Forms.Application.DoEvents()
-        Loop While ExitCode = STILL_ALIVE
+        Loop While ExitCode = STILL_ACTIVE
         CloseHandle(hProcess)
         isDone = -1
 
@@ -86,7 +86,7 @@ Module UtilityMod
         Do
             GetExitCodeProcess(hProcess, ExitCode)
             System.Windows.Forms.Application.DoEvents()
-        Loop While ExitCode = STILL_ALIVE
+        Loop While ExitCode = STILL_ACTIVE
         CloseHandle(hProcess)
         isDone = -1
 
@@ -113,7 +113,7 @@ Module UtilityMod
         Do
             GetExitCodeProcess(hProcess, ExitCode)
             System.Windows.Forms.Application.DoEvents()
-        Loop While ExitCode = STILL_ALIVE
+        Loop While ExitCode = STILL_ACTIVE
         CloseHandle(hProcess)
         isDone = -1
 
@@ -131,7 +131,7 @@ Module UtilityMod
         Do
             GetExitCodeProcess(hProcess, ExitCode)
             System.Windows.Forms.Application.DoEvents()
-        Loop While ExitCode = STILL_ALIVE
+        Loop While ExitCode = STILL_ACTIVE
         CloseHandle(hProcess)
         isDone = -1
 
@@ -149,7 +149,7 @@ Module UtilityMod
         Do
             GetExitCodeProcess(hProcess, ExitCode)
             System.Windows.Forms.Application.DoEvents()
-        Loop While ExitCode = STILL_ALIVE
+        Loop While ExitCode = STILL_ACTIVE
         CloseHandle(hProcess)
         isDone = -1
 
@@ -167,7 +167,7 @@ Module UtilityMod
         Do
             GetExitCodeProcess(hProcess, ExitCode)
             System.Windows.Forms.Application.DoEvents()
-        Loop While ExitCode = STILL_ALIVE
+        Loop While ExitCode = STILL_ACTIVE
         CloseHandle(hProcess)
         isDone = -1
 
