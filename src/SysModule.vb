@@ -527,7 +527,7 @@ Module SysModule
                     End If
                     ' labled Disk
                     If bResult Then
-                        bResult = FnLableDisk()
+                        bResult = FnLabelDisk()
                         Application.DoEvents()
                     End If
                 Else
@@ -570,7 +570,7 @@ Module SysModule
                     End If
                     ' labled Disk
                     If bResult Then
-                        bResult = FnLableDisk()
+                        bResult = FnLabelDisk()
                         Application.DoEvents()
                     End If
                 End If
@@ -594,7 +594,7 @@ Module SysModule
                 If bResult Then
                     Mainfrm.lblStatus.Text = oLangMsg(oLangCode - 1, 4)
                     Application.DoEvents()
-                    bResult = FnVisaDiskpart()
+                    bResult = FnVistaDiskpart()
                     Mainfrm.pbProcess.Value = Mainfrm.pbProcess.Value + 1
                     Application.DoEvents()
                 End If
@@ -625,7 +625,7 @@ Module SysModule
 
                 '   labled Disk
                 If bResult Then
-                    bResult = FnLableDisk()
+                    bResult = FnLabelDisk()
                     Application.DoEvents()
                 End If
             End If
@@ -646,7 +646,7 @@ Module SysModule
                 If bResult Then
                     Mainfrm.lblStatus.Text = oLangMsg(oLangCode - 1, 4)
                     Application.DoEvents()
-                    bResult = FnVisaDiskpart()
+                    bResult = FnVistaDiskpart()
                     Mainfrm.pbProcess.Value = Mainfrm.pbProcess.Value + 1
                     Application.DoEvents()
                 End If
@@ -674,7 +674,7 @@ Module SysModule
 
                 '   labled Disk
                 If bResult Then
-                    bResult = FnLableDisk()
+                    bResult = FnLabelDisk()
                     Application.DoEvents()
                 End If
             End If
@@ -761,7 +761,7 @@ Module SysModule
     ''' Returns False when diskpart cannot be started. If the script file is absent, diskpart is
     ''' not run at all.
     ''' </summary>
-    Public Function FnVisaDiskpart() As Boolean
+    Public Function FnVistaDiskpart() As Boolean
         Dim bRet As Boolean
         Dim sFullFileName As String
         bRet = True
@@ -992,7 +992,7 @@ Module SysModule
         Return bRet
     End Function
 
-    Public Function FnLableDisk() As Boolean
+    Public Function FnLabelDisk() As Boolean
         Dim bRet As Boolean
         bRet = True
         GetDiskInfo()
@@ -1011,7 +1011,7 @@ Module SysModule
             bRet = False
             MsgBox(oLangMsg(oLangCode - 1, 14), vbOKOnly + vbInformation, oLangMsg(oLangCode - 1, 10))
         Else
-            bRet = fnLable(sDiskName)
+            bRet = fnLabel(sDiskName)
         End If
 
         Return bRet

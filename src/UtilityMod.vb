@@ -155,12 +155,12 @@ Module UtilityMod
 
     End Function
 
-    Public Function fnLable(ByVal sDriveName As String) As Boolean
+    Public Function fnLabel(ByVal sDriveName As String) As Boolean
         On Error Resume Next
         Dim t As Long
         ' With "E:" this builds "E:OS_Setup_USB", a drive followed by a label.
         t = Shell(Environment.GetEnvironmentVariable("SystemRoot") + "\system32\label.exe " & sDriveName & "OS_Setup_USB", AppWinStyle.Hide, True)
-        fnLable = (Err.Number = 0)
+        fnLabel = (Err.Number = 0)
         hProcess = OpenProcess(SYNCHRONIZE Or _
                   PROCESS_QUERY_INFORMATION, 0, t)
         isDone = 0
