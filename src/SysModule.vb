@@ -17,11 +17,10 @@ Module SysModule
     Public iSysType As Integer
     Public sAppPath As String
     ''' <summary>
-    ''' The names say Integer, but these constants are strings. They are appended to the text of
-    ''' messages 13 and 14.
+    ''' Appended to the text of messages 13 and 14.
     ''' </summary>
-    Public Const iErrCode01 = "0x01"
-    Public Const iErrCode02 = "0x02"
+    Public Const sErrCode01 = "0x01"
+    Public Const sErrCode02 = "0x02"
     Public oDiskNameArr() As String
     Public oDiskIndexArr() As Integer
     Public oDiskVIDArr() As String
@@ -133,8 +132,8 @@ Module SysModule
         oLangMsg(0, 10) = "系統訊息"
         oLangMsg(0, 11) = "轉換程序即將開始..." + Chr(13) + Chr(10) + Chr(13) + Chr(10) + "來源端:  xSrc" + Chr(13) + Chr(10) + "目的端:  xDest" + Chr(13) + Chr(10) + Chr(13) + Chr(10) + "警告：目的端資料將會被清除，請確定備份後再按確定後繼續..."
         oLangMsg(0, 12) = "轉換完畢"
-        oLangMsg(0, 13) = "轉換失敗，Error Code：" + iErrCode01
-        oLangMsg(0, 14) = "磁碟資訊遺失，Error Code：" + iErrCode02
+        oLangMsg(0, 13) = "轉換失敗，Error Code：" + sErrCode01
+        oLangMsg(0, 14) = "磁碟資訊遺失，Error Code：" + sErrCode02
         oLangMsg(0, 15) = "轉換失敗!"
         oLangMsg(0, 16) = "需要管理者權限，請確認您執行本程式時，是'以系統管理員身分執行'。"
         oLangMsg(0, 17) = "請放入4GB(含)以上容量的Kestrel隨身碟至目的端，再繼續。"
@@ -155,8 +154,8 @@ Module SysModule
         oLangMsg(1, 10) = "系统讯息"
         oLangMsg(1, 11) = "转换程序即将开始..." + Chr(13) + Chr(10) + Chr(13) + Chr(10) + "来源端:  xSrc" + Chr(13) + Chr(10) + "目的端:  xDest" + Chr(13) + Chr(10) + Chr(13) + Chr(10) + "警告：目的端数据将会被清除，请确定备份后再按确定后继续..."
         oLangMsg(1, 12) = "转换完毕"
-        oLangMsg(1, 13) = "转换失败，Error Code：" + iErrCode01
-        oLangMsg(1, 14) = "磁盘信息遗失，Error Code：" + iErrCode02
+        oLangMsg(1, 13) = "转换失败，Error Code：" + sErrCode01
+        oLangMsg(1, 14) = "磁盘信息遗失，Error Code：" + sErrCode02
         oLangMsg(1, 15) = "转换失败!"
         oLangMsg(1, 16) = "需要管理者权限，请确认您执行本程序时，是'以系统管理员身分执行'。"
         oLangMsg(1, 17) = "请放入4GB(含)以上容量的Kestrel随身碟至目的端，再继续。"
@@ -177,8 +176,8 @@ Module SysModule
         oLangMsg(2, 10) = "System Message"
         oLangMsg(2, 11) = "The conversion is being started." + Chr(13) + Chr(10) + Chr(13) + Chr(10) + "Source drive:  xSrc" + Chr(13) + Chr(10) + "Destination drive:  xDest" + Chr(13) + Chr(10) + Chr(13) + Chr(10) + "WARNING: Data in destination drive will be ALL ERASED!" + Chr(13) + Chr(10) + "         Make sure you have backed up. Then press OK to continue..."
         oLangMsg(2, 12) = "Conversion Complete"
-        oLangMsg(2, 13) = "Conversion Failed, Error Code：" + iErrCode01
-        oLangMsg(2, 14) = "Disk Info Lost, Error Code：" + iErrCode02
+        oLangMsg(2, 13) = "Conversion Failed, Error Code：" + sErrCode01
+        oLangMsg(2, 14) = "Disk Info Lost, Error Code：" + sErrCode02
         oLangMsg(2, 15) = "Conversion Failed!"
         oLangMsg(2, 16) = "Administrator priviledge needed, please make sure that you have 'run as administrator'."
         oLangMsg(2, 17) = "Please insert an A-DATA USB flash drive at least 4GB into destination drive then continue."
@@ -319,9 +318,9 @@ Module SysModule
         Dim objUSB As ManagementObject
         Dim objquery As New SelectQuery("Win32_USBHub")
         Dim objsearch As New ManagementObjectSearcher(objquery)
-        Dim i, j, k, CYSARIANoArr, ReallyCYSARIANo, RootHubCount As Integer
+        Dim i, j, k, CYSARIANoArr, ReallyCYSARIANo, NonRootHubCount As Integer
         ReallyCYSARIANo = 0
-        RootHubCount = 0
+        NonRootHubCount = 0
         k = 0
         For i = 0 To oDiskVIDArr.Length - 1
             If (oDiskIndexArr(i) = 0) Then
@@ -333,14 +332,14 @@ Module SysModule
         Next
         For Each objUSB In objsearch.Get
             If objUSB("Caption").ToString <> "USB Root Hub" Then
-                RootHubCount += 1
+                NonRootHubCount += 1
             End If
         Next
         ' Hubs in excess of the marked entries are skipped from the front, so only the last
         ' ReallyCYSARIANo hubs are used. When there are fewer hubs, the difference is negative
         ' and no hub is skipped.
-        CYSARIANoArr = RootHubCount - ReallyCYSARIANo
-        If ReallyCYSARIANo <> RootHubCount Then
+        CYSARIANoArr = NonRootHubCount - ReallyCYSARIANo
+        If ReallyCYSARIANo <> NonRootHubCount Then
             j = 0
             For Each objUSB In objsearch.Get
                 If objUSB("Caption").ToString <> "USB Root Hub" Then
