@@ -55,7 +55,7 @@ Module SysModule
         ' 3.
         Dim sTempStr As String
         'Get the system Version 1->XP 2->Vista 3->Win7
-        sTempStr = Mid(My.Computer.Info.OSVersion.ToString(), 1, 3)
+        sTempStr = Mid(My.Computer.Info.OSVersion, 1, 3)
 
         If Mid(sTempStr, 1, 1) = "5" Then
             iSysType = 1

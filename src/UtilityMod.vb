@@ -197,27 +197,23 @@ Module UtilityMod
             ' Deeper folders are filled before this folder's own files are copied.
             fnCopyFile(dir.FullName, sDest)
 
-            Dim sdir As New DirectoryInfo(dir.FullName)
-            Fils = sdir.GetFiles
+            Fils = dir.GetFiles
 
             For Each Fil In Fils
                 Mainfrm.lblStatus.Text = "Copy File: " & Fil.Name
                 File.Copy(Fil.FullName, sDest & Mid(Fil.FullName, 4), True)
                 System.Windows.Forms.Application.DoEvents()
             Next
-            sdir = Nothing
         Next
 
         ' Files at the top level of sSrc are copied last.
-        Dim mdir1 As New DirectoryInfo(sSrc)
-        Fils = mdir1.GetFiles
+        Fils = mDir.GetFiles
 
         For Each Fil In Fils
             Mainfrm.lblStatus.Text = "Copy File: " & Fil.Name
             File.Copy(Fil.FullName, sDest & Mid(Fil.FullName, 4), True)
             System.Windows.Forms.Application.DoEvents()
         Next
-        mdir1 = Nothing
         mDir = Nothing
     End Sub
 
