@@ -130,7 +130,7 @@ Module SysModule
         oLangMsg(0, 8) = "更新"
         oLangMsg(0, 9) = "請選擇「來源端」及「目的端」"
         oLangMsg(0, 10) = "系統訊息"
-        oLangMsg(0, 11) = "轉換程序即將開始..." + Chr(13) + Chr(10) + Chr(13) + Chr(10) + "來源端:  xSrc" + Chr(13) + Chr(10) + "目的端:  xDest" + Chr(13) + Chr(10) + Chr(13) + Chr(10) + "警告：目的端資料將會被清除，請確定備份後再按確定後繼續..."
+        oLangMsg(0, 11) = "轉換程序即將開始..." + vbCrLf + vbCrLf + "來源端:  xSrc" + vbCrLf + "目的端:  xDest" + vbCrLf + vbCrLf + "警告：目的端資料將會被清除，請確定備份後再按確定後繼續..."
         oLangMsg(0, 12) = "轉換完畢"
         oLangMsg(0, 13) = "轉換失敗，Error Code：" + sErrCode01
         oLangMsg(0, 14) = "磁碟資訊遺失，Error Code：" + sErrCode02
@@ -152,7 +152,7 @@ Module SysModule
         oLangMsg(1, 8) = "更新"
         oLangMsg(1, 9) = "请选择「来源端」及「目的端」"
         oLangMsg(1, 10) = "系统讯息"
-        oLangMsg(1, 11) = "转换程序即将开始..." + Chr(13) + Chr(10) + Chr(13) + Chr(10) + "来源端:  xSrc" + Chr(13) + Chr(10) + "目的端:  xDest" + Chr(13) + Chr(10) + Chr(13) + Chr(10) + "警告：目的端数据将会被清除，请确定备份后再按确定后继续..."
+        oLangMsg(1, 11) = "转换程序即将开始..." + vbCrLf + vbCrLf + "来源端:  xSrc" + vbCrLf + "目的端:  xDest" + vbCrLf + vbCrLf + "警告：目的端数据将会被清除，请确定备份后再按确定后继续..."
         oLangMsg(1, 12) = "转换完毕"
         oLangMsg(1, 13) = "转换失败，Error Code：" + sErrCode01
         oLangMsg(1, 14) = "磁盘信息遗失，Error Code：" + sErrCode02
@@ -174,7 +174,7 @@ Module SysModule
         oLangMsg(2, 8) = "Refresh"
         oLangMsg(2, 9) = "Please Select 'Source Drive' And 'Destination Drive'"
         oLangMsg(2, 10) = "System Message"
-        oLangMsg(2, 11) = "The conversion is being started." + Chr(13) + Chr(10) + Chr(13) + Chr(10) + "Source drive:  xSrc" + Chr(13) + Chr(10) + "Destination drive:  xDest" + Chr(13) + Chr(10) + Chr(13) + Chr(10) + "WARNING: Data in destination drive will be ALL ERASED!" + Chr(13) + Chr(10) + "         Make sure you have backed up. Then press OK to continue..."
+        oLangMsg(2, 11) = "The conversion is being started." + vbCrLf + vbCrLf + "Source drive:  xSrc" + vbCrLf + "Destination drive:  xDest" + vbCrLf + vbCrLf + "WARNING: Data in destination drive will be ALL ERASED!" + vbCrLf + "         Make sure you have backed up. Then press OK to continue..."
         oLangMsg(2, 12) = "Conversion Complete"
         oLangMsg(2, 13) = "Conversion Failed, Error Code：" + sErrCode01
         oLangMsg(2, 14) = "Disk Info Lost, Error Code：" + sErrCode02

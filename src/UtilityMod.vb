@@ -78,7 +78,7 @@ Module UtilityMod
         Dim t As Long
         ' The source must end in a backslash, e.g. "D:\" gives "D:\*.*". /s /e copy all
         ' subfolders, including empty ones; /y overwrites without asking.
-        t = Shell(Environment.GetEnvironmentVariable("SystemRoot") + "\system32\xcopy.exe " & Chr(34) & sSrcDriveName & "*.*" & Chr(34) & " /s /e /f /y " & sDestDriveName, AppWinStyle.Hide, True)
+        t = Shell(Environment.GetEnvironmentVariable("SystemRoot") + "\system32\xcopy.exe " & ControlChars.Quote & sSrcDriveName & "*.*" & ControlChars.Quote & " /s /e /f /y " & sDestDriveName, AppWinStyle.Hide, True)
         fnXCopy = (Err.Number = 0)
         hProcess = OpenProcess(SYNCHRONIZE Or _
                   PROCESS_QUERY_INFORMATION, 0, t)
